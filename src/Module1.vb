@@ -110,55 +110,57 @@ Module Module1
         Dim extract_count As Integer = 0
         Dim star_extracted As String()
         Dim zStream As New ZipInputStream(File.OpenRead(zipfilename))
-        ReDim star_extracted(0)
-        ' Loop through each file in the Zip file (this will include folders)
-        Dim zEntry As ZipEntry
-        extract_count = 0
-        zEntry = zStream.GetNextEntry()
-        Do Until zEntry Is Nothing
-
-            ' If the file contains data extract it
-            If zEntry.Size > 0 Then
-
-
-                ' Extract the file name and create a temp path and file
-                ' variable based on the file name of the zip entry
-
-                strEntryName = zEntry.Name
-                If strEntryName = String.Empty Then
-
-                Else
-
-                    strTempDir = System.IO.Path.GetTempPath()
-                    ' Folder structure is dropped and entries are written to the temp folder by
-                    ' file name. Two entries with the same name overwrite each other, yet both
-                    ' paths are listed.
-                    strTempFile = strTempDir & GetFileName(strEntryName)
-                    fileWriter = File.Create(strTempFile)
-                    intSize = 2048
-                    ' ReDim takes the upper bound, so the buffer holds 2049 bytes.
-                    ReDim buffer(intSize)
-                    entry_done = True
-                    Do
-                        intSize = zStream.Read(buffer, 0, buffer.Length)
-                        If intSize > 0 Then
-                            fileWriter.Write(buffer, 0, intSize)
-                        Else
-                            Exit Do
-                        End If
-                    Loop
-                    fileWriter.Close()
-
-
-                    extract_count = extract_count + 1
-                    ReDim Preserve star_extracted(extract_count)
-
-                    star_extracted(extract_count) = strTempFile
-                End If
-            End If
+        Using zStream
+            ReDim star_extracted(0)
+            ' Loop through each file in the Zip file (this will include folders)
+            Dim zEntry As ZipEntry
+            extract_count = 0
             zEntry = zStream.GetNextEntry()
-        Loop
-        zStream.Close()
+            Do Until zEntry Is Nothing
+
+                ' If the file contains data extract it
+                If zEntry.Size > 0 Then
+
+
+                    ' Extract the file name and create a temp path and file
+                    ' variable based on the file name of the zip entry
+
+                    strEntryName = zEntry.Name
+                    If strEntryName = String.Empty Then
+
+                    Else
+
+                        strTempDir = System.IO.Path.GetTempPath()
+                        ' Folder structure is dropped and entries are written to the temp folder by
+                        ' file name. Two entries with the same name overwrite each other, yet both
+                        ' paths are listed.
+                        strTempFile = strTempDir & GetFileName(strEntryName)
+                        fileWriter = File.Create(strTempFile)
+                        Using fileWriter
+                            intSize = 2048
+                            ' ReDim takes the upper bound, so the buffer holds 2049 bytes.
+                            ReDim buffer(intSize)
+                            entry_done = True
+                            Do
+                                intSize = zStream.Read(buffer, 0, buffer.Length)
+                                If intSize > 0 Then
+                                    fileWriter.Write(buffer, 0, intSize)
+                                Else
+                                    Exit Do
+                                End If
+                            Loop
+                        End Using
+
+
+                        extract_count = extract_count + 1
+                        ReDim Preserve star_extracted(extract_count)
+
+                        star_extracted(extract_count) = strTempFile
+                    End If
+                End If
+                zEntry = zStream.GetNextEntry()
+            Loop
+        End Using
         If entry_done Then
             Return star_extracted
         End If

@@ -77,10 +77,9 @@ Public Class frm_update
                         Try
                             If InStr(r(x).ToString(), proc) > 0 Then
                                 r(x).Kill()
-                                ' Kill only requests termination. The pause and the message
-                                ' pumping give the process time to exit and release its files
-                                ' before they are replaced.
-                                Threading.Thread.Sleep(100)
+                                ' Kill only requests termination. Waiting for the exit lets the
+                                ' process release its files before they are replaced.
+                                r(x).WaitForExit()
                                 Application.DoEvents()
                                 Application.DoEvents()
                                 Application.DoEvents()
