@@ -108,10 +108,10 @@ Module Module1
         Dim buffer As Byte()
         Dim entry_done As Boolean
         Dim extract_count As Integer = 0
-        Dim star_extracted As String()
+        Dim arr_extracted As String()
         Dim zStream As New ZipInputStream(File.OpenRead(zipfilename))
         Using zStream
-            ReDim star_extracted(0)
+            ReDim arr_extracted(0)
             ' Loop through each file in the Zip file (this will include folders)
             Dim zEntry As ZipEntry
             extract_count = 0
@@ -153,18 +153,18 @@ Module Module1
 
 
                         extract_count = extract_count + 1
-                        ReDim Preserve star_extracted(extract_count)
+                        ReDim Preserve arr_extracted(extract_count)
 
-                        star_extracted(extract_count) = strTempFile
+                        arr_extracted(extract_count) = strTempFile
                     End If
                 End If
                 zEntry = zStream.GetNextEntry()
             Loop
         End Using
         If entry_done Then
-            Return star_extracted
+            Return arr_extracted
         End If
-        Return star_extracted
+        Return arr_extracted
 
     End Function
 End Module
