@@ -102,11 +102,10 @@ Module Module1
     Public Function UnzipFile(ByVal zipfilename As String) As String()
         Dim strEntryName As String
         Dim strTempDir As String
-        Static strTempFile As String
+        Dim strTempFile As String
         Dim fileWriter As FileStream
         Dim intSize As Integer
         Dim buffer As Byte()
-        Dim entry_done As Boolean
         Dim extract_count As Integer = 0
         Dim arr_extracted As String()
         Dim zStream As New ZipInputStream(File.OpenRead(zipfilename))
@@ -140,7 +139,6 @@ Module Module1
                             intSize = 2048
                             ' ReDim takes the upper bound, so the buffer holds 2049 bytes.
                             ReDim buffer(intSize)
-                            entry_done = True
                             Do
                                 intSize = zStream.Read(buffer, 0, buffer.Length)
                                 If intSize > 0 Then
@@ -161,9 +159,6 @@ Module Module1
                 zEntry = zStream.GetNextEntry()
             Loop
         End Using
-        If entry_done Then
-            Return arr_extracted
-        End If
         Return arr_extracted
 
     End Function
