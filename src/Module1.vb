@@ -42,7 +42,6 @@ Module Module1
         Dim i As Integer
         Dim CALLER_DIR As String = ""
         Dim name_of_file As String
-        Dim filename_from As Object
 
         Dim cp_filename_from As String
         Dim cp_filename_to As String
@@ -53,9 +52,8 @@ Module Module1
 
             For i = 0 To UBound(a_filename) ' Loop through the files
 
-                filename_from = a_filename(i)
-                name_of_file = System.IO.Path.GetFileName(filename_from)
-                cp_filename_from = filename_from
+                cp_filename_from = a_filename(i)
+                name_of_file = System.IO.Path.GetFileName(cp_filename_from)
                 ' Only the file name is kept, so every file lands directly in the caller's folder
                 ' and replaces any file of the same name there.
                 cp_filename_to = CALLER_DIR & "\" & name_of_file

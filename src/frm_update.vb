@@ -25,8 +25,6 @@ Public Class frm_update
     ''' only after the copy, so it does not hold the files open while they are replaced.
     ''' </summary>
     Public Sub StartUPdate()
-        Dim tmp_filename As String = ""
-        Dim file_to_download As String = ""
         Dim arr_files() As String
         Me.Cursor = Cursors.Default
         Try
@@ -103,7 +101,6 @@ Public Class frm_update
     End Function
     Public Function KillProcess(ByVal proc_id) As Boolean
         Dim r As Process
-        Dim x As Integer = 0
 
         Try
             r = Process.GetProcessById(proc_id)
