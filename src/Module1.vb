@@ -24,8 +24,8 @@ Module Module1
             Console.WriteLine("Syntax error.")
             Return
         End If
-        GB_Caller = args(1).ToString
-        GB_filenames = args(2).ToString
+        GB_Caller = args(1)
+        GB_filenames = args(2)
 
         Application.Run(My.Forms.frm_update)
 

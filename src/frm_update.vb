@@ -225,7 +225,7 @@ Public Class frm_update
             ElseIf bytes >= 1024 Then
                 SetBytes = Format((bytes / 1024), "#0.00") & " KB"
             ElseIf bytes < 1024 Then
-                SetBytes = Fix(bytes) & " Bytes"
+                SetBytes = bytes & " Bytes"
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
